@@ -219,7 +219,7 @@ Module JK_CDNXL
                 End If
                 .Rozliczac = 1
                 .Struktura = 1
-                Form_Status_Dodaj_Opis("    Dodaję dokument: " & (pom_tab_TraNag_row(10) & ""))
+                Form_Status_Dodaj_Opis("    Dodaję dokument: " & (pom_tab_TraNag_row(8) & ""))
 
                 .DokumentObcy = pom_tab_TraNag_row(8) & ""
 
