@@ -5,7 +5,8 @@ Public Class Form1Testy
     <Fact>
     Public Sub Start_bierze_NIP_i_Gid_firmy_i_pokazuje_wersje_demo()
         UI(Sub()
-               Dim Form As Form1 = Okno_Programu()
+               Dim Form As New Form1
+               Form.Show()
                ' Of the two companies named "Firma O'Test" the one with the highest Frm_GidNumer wins.
                Assert.Equal("5260001246", Rejestr_Odczytaj("NIP"))
                Assert.Equal(7, JK_CDNXL.GidNumer_XL)
@@ -16,6 +17,7 @@ Public Class Form1Testy
                Assert.False(Form.ComboBox_Importuj_Do_Firmy.Enabled)
                Assert.False(Form.Button_Zapisz.Enabled)
                Assert.Equal("SPR", JK_CDNXL.pom_rejestr)
+               Form.Close()
            End Sub)
     End Sub
 
