@@ -1,4 +1,3 @@
-Imports JK_ImportVAT_BP_XL
 
 ''' <summary>The start and the two loads, through Form1 as the program shows it.</summary>
 Public Class Form1Testy

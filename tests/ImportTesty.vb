@@ -1,4 +1,3 @@
-Imports JK_ImportVAT_BP_XL
 
 ''' <summary>The import into the VAT register (JK_CDNXL) with the stand-ins running.</summary>
 Public Class ImportTesty

@@ -1,8 +1,6 @@
 ' Stand-in for System.Data.OleDb with the Microsoft.ACE.OLEDB.12.0 text driver, which Mono lacks
 ' (its OleDb is not implemented). Compiled into the program's own project off Windows only; it holds
 ' just what Form1 calls and reads a delimited text file as the driver does, by its Schema.ini.
-Imports System.IO
-Imports System.Text.RegularExpressions
 
 Namespace Global.System.Data.OleDb
     Public Class OleDbConnection

@@ -2,12 +2,6 @@
 ' enough TDS for Mono's SqlClient, and hands every statement on to SQLite (Mono.Data.Sqlite): the
 ' ERP database is <folder>/CDN.db, attached as schema CDN, whatever login and catalog are asked for.
 ' Start: mono SqlServer.exe <folder> [port]   (port 1433 when none is given)
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 
 Public Module Program
     Sub Main(ByVal args() As String)

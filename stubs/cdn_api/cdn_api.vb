@@ -1,7 +1,6 @@
 ' Stand-in for the ERP system's API (cdn_api). The ERP system itself can't be had here: these
 ' functions do its work in the ERP database, the SQLite file CDN.db that the SQL Server stand-in
 ' (stubs/SqlServer) serves, found in the current folder at login. 0 means success.
-Imports Mono.Data.Sqlite
 
 Public Class cdn_api
     Private Shared ReadOnly Sesje As New Dictionary(Of Integer, SqliteConnection)
