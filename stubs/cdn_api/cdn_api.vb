@@ -73,7 +73,8 @@ Public Class cdn_api
     End Function
 
     Public Shared Function XLDodajVAT(ByVal Dokument As Integer, ByVal Info As XLVatInfo_20220) As Integer
-        If Stan(Dokument) <> 0 Then Return Stan(Dokument)
+        Dim Blad As Integer = Stan(Dokument)
+        If Blad <> 0 Then Return Blad
         Wykonaj(Dokumenty(Dokument), "INSERT INTO TraVat (TrV_GIDNumer, TrV_StawkaPod, TrV_Netto, TrV_Vat, TrV_DeklRok, TrV_DeklMiesiac) " &
                 "VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", Dokument, Info.StawkaPod, Kwota(Info.Wartosc), Kwota(Info.WartoscVat), Info.DeklRok, Info.DeklMiesiac)
         Return 0
@@ -81,7 +82,8 @@ Public Class cdn_api
 
     ''' <summary>Tryb 1 closes the document (114 without VAT lines); Tryb -1 deletes it with its lines.</summary>
     Public Shared Function XLZamknijDokument(ByVal Dokument As Integer, ByVal Info As XLZamkniecieDokumentuInfo_20220) As Integer
-        If Stan(Dokument) <> 0 Then Return Stan(Dokument)
+        Dim Blad As Integer = Stan(Dokument)
+        If Blad <> 0 Then Return Blad
         Dim Baza As SqliteConnection = Dokumenty(Dokument)
         If Info.Tryb = -1 Then
             Wykonaj(Baza, "DELETE FROM TraVat WHERE TrV_GIDNumer = @p0; DELETE FROM TraNag WHERE TrN_GIDNumer = @p0", Dokument)
