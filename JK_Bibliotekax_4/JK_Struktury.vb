@@ -9,19 +9,17 @@ Public Module JK_Struktury
             End Enum
 
             Public Nazwa As String
-            Public Wartosc_Domyslna As String
-            Public Opis As String
             Public Typ As MyApp_Par_Dodatkowe_Enum_Typ_Elementow
             Public Elementy As String()
         End Class
 
         ''' <summary>
-        ''' Registers a setting and stores its default in the registry when no value is stored yet.
+        ''' Registers a setting (name, type, items: what the configuration dialog shows) and stores its default in the registry when no value is stored yet.
         ''' </summary>
         Public Sub AddNew(ByVal Nazwa As String, ByVal Wartosc_Domyslna As String, Optional ByVal Opis As String = "",
                           Optional ByVal Typ As Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow = Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.Tekst,
                           Optional ByVal Elementy As String() = Nothing)
-            Lista.Add(New Par_Dodatkowy With {.Nazwa = Nazwa, .Wartosc_Domyslna = Wartosc_Domyslna, .Opis = Opis, .Typ = Typ, .Elementy = Elementy})
+            Lista.Add(New Par_Dodatkowy With {.Nazwa = Nazwa, .Typ = Typ, .Elementy = Elementy})
             If Microsoft.Win32.Registry.GetValue(Klucz_Programu, Nazwa, Nothing) Is Nothing Then
                 Rejestr_Zapisz(Nazwa, Wartosc_Domyslna)
             End If

@@ -11,7 +11,6 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Sub Open()
-            If Not Directory.Exists(Folder) Then Throw New DirectoryNotFoundException("Nie znaleziono folderu: " & Folder)
         End Sub
 
         Public Sub Close()
