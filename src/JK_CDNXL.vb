@@ -12,8 +12,9 @@ Module JK_CDNXL
     ''' </summary>
     Public Wersja_API_XL As Integer = 20220
     ''' <summary>
-    ''' Shared handle of the document being built. XLNowyDokument sets it, and adding lines, closing
-    ''' and deleting all read it, so these steps must run in that order for each invoice.
+    ''' Shared handle of the document being built. It is reset before each header, XLNowyDokument
+    ''' sets it, and adding lines, closing and deleting all read it, so these steps must run in that
+    ''' order for each invoice.
     ''' </summary>
     Public IDDokumentu As Int64
 
@@ -123,6 +124,7 @@ Module JK_CDNXL
                                                     Case 39 + IIf(POM_VAT_7 = True, 4, 0) : GTU = "B_MPV_PROWIZJA" : IsSW = 1
 
                                                     Case 40 + IIf(POM_VAT_7 = True, 4, 0) : GTU = "MPP" : IsSW = 1
+                                                    Case Else : Continue For
                                                 End Select
 
                                                 Dim SQL_Text As String = "INSERT INTO CDN.TraJPK (TrJ_TrNTyp, TrJ_TrNFirma, TrJ_TrNNumer, TrJ_TrNLp, TrJ_Wartosc) VALUES (" & 2033 & "," & GidFirma_XL & "," & Dokumet_GIDNumer & "," & 0 & ",'" & GTU & "')"
@@ -180,6 +182,8 @@ Module JK_CDNXL
 
     Public Function JK_XLDodajDokumentRejestruVAT(ByVal pom_tab_TraNag_row As DataRow) As Integer
         Dim ZwrInfo As New XLDokumentNagInfo_20220
+        ' Reset so that a header that fails leaves no earlier document's handle behind.
+        IDDokumentu = 0
         Try
             With ZwrInfo
                 .Wersja = Wersja_API_XL
@@ -338,7 +342,7 @@ Module JK_CDNXL
 
         'Zatwierdzenie dokumentu
 
-        Wynik_XL = cdn_api.cdn_api.XLZamknijDokument(Sesja_XL, ZamDok)        'Zatwierdzenie dokumentu w bazie programu Comarch ERP XL (nie powoduje żadnych zmian w księgach firmy)
+        Wynik_XL = cdn_api.cdn_api.XLZamknijDokument(GIDNumer, ZamDok)        'Zatwierdzenie dokumentu w bazie programu Comarch ERP XL (nie powoduje żadnych zmian w księgach firmy)
         If Wynik_XL <> 0 Then
             Form_Status_Dodaj_Opis("#C    Błąd: " & Wynik_XL)
             Exit Sub
@@ -352,7 +356,8 @@ Module JK_CDNXL
     ''' <summary>
     ''' Adds one VAT line per rate in the order 5%, 8%, 23%. Columns 24/25, 21/22 and 18/19 hold the
     ''' net and VAT amounts. StawkaPod is in hundredths of a percent, so 500 means 5%. Returns False
-    ''' if no rate was added or if any API call fails; the caller then deletes the document.
+    ''' if no rate was added, a cell cannot be read or any API call fails; the caller then deletes
+    ''' the document.
     ''' </summary>
     Public Function JK_XLDodajPozycjeDokumentRejestruVAT(ByVal GIDNumer As Integer, ByVal _DataTable_FA_row As DataRow) As Boolean
         Dim Wynik_Pom As Boolean = True
@@ -363,9 +368,9 @@ Module JK_CDNXL
         Dim ZwrVatInfo As New XLVatInfo_20220
 
         Try
-            ' A zero amount skips the rate. So does an amount that cannot be read as a number,
-            ' because the exception is swallowed by the Catch below. Dots are turned into commas
-            ' to match a comma decimal separator.
+            ' A zero amount skips the rate. An amount or date that cannot be read ends the lines
+            ' with False through the Catch below. Dots are turned into commas to match a comma
+            ' decimal separator.
             If (JK_Null(_DataTable_FA_row(24), 0).ToString.Replace(".", ",") + 0) <> 0 Then
                 ' 5%
                 ZwrVatInfo = New XLVatInfo_20220
@@ -403,7 +408,8 @@ Module JK_CDNXL
 
 
         Catch ex As Exception
-            Dim myInt = 0
+            Form_Status_Dodaj_Opis("#C    Błąd: " & ex.Message)
+            Return False
         End Try
         '------------ 8% --------------------------
 
@@ -444,7 +450,8 @@ Module JK_CDNXL
 
             End If
         Catch ex As Exception
-            Dim myInt = 0
+            Form_Status_Dodaj_Opis("#C    Błąd: " & ex.Message)
+            Return False
         End Try
         '------------ 23% --------------------------
 
@@ -485,7 +492,8 @@ Module JK_CDNXL
             End If
 
         Catch ex As Exception
-            Dim myInt = 0
+            Form_Status_Dodaj_Opis("#C    Błąd: " & ex.Message)
+            Return False
         End Try
 
         If Wstawiono_23 = False Then
@@ -603,7 +611,7 @@ Module JK_CDNXL
             If Not IsNumeric(Mid(Knt_Nip, 1, 2)) And Knt_Nip.ToUpper <> "BRAK" Then
                 Knt_Nip = Mid(Knt_Nip, 3)
             End If
-            If Knt_Nip.ToUpper.Trim = "BRAK" Then
+            If Knt_Nip.ToUpper.Trim = "BRAK" Or Knt_Nip = "" Then
                 ZwrInfo.NipE = ""
                 ZwrInfo.Akronim = Rejestr_Odczytaj("Kontrahent jednorazowy").ToString.Trim
             Else
@@ -655,11 +663,15 @@ Module JK_CDNXL
                 End Try
             End If
             Dim Wynik_Knt As Integer = cdn_api.cdn_api.XLNowyKontrahent(Sesja_XL, Knt_GIDNumer_Out, ZwrInfo)
+            If Wynik_Knt <> 0 Then
+                Form_Status_Dodaj_Opis("#C    Błąd: Nie dodano kontrahenta [" & ZwrInfo.Akronim & "]: " & Wynik_Knt)
+                Return -1
+            End If
             Form_Status_Dodaj_Opis("#PDodano kontrahenta: [" & ZwrInfo.Akronim & "] " & ZwrInfo.Nazwa1)
 
             Knt_GIDNumer = Knt_GIDNumer_Out
         Catch ex As Exception
-            ' Only an exception gives -1 here; the caller then skips the invoice.
+            ' An exception gives -1 here, as does a refused add above; the caller then skips the invoice.
             Knt_GIDNumer = -1
         End Try
         Return Knt_GIDNumer

@@ -48,16 +48,20 @@ Public Class ImportTesty
 
     <Fact>
     Public Sub Kontrahent_znaleziony_po_NIP_bez_prefiksu_albo_dodany_raz_a_BRAK_to_jednorazowy()
-        SQL("INSERT INTO CDN.KntKarty (Knt_Akronim, Knt_Nazwa1, Knt_Nip) VALUES ('ISTNIEJACY', 'Stary klient', '1234563218')")
+        ' The API refuses to add 7770001122: a card with that acronym but another NIP exists.
+        SQL("INSERT INTO CDN.KntKarty (Knt_Akronim, Knt_Nazwa1, Knt_Nip) VALUES ('ISTNIEJACY', 'Stary klient', '1234563218'), ('7770001122', 'Inny', '')")
         Importuj(Tabela(Faktura("FV/1", "PL 123-456-32-18", "2024-01-10", "", Dwadziescia_Trzy),
                         Faktura("FV/2", "5260001246", "2024-01-10", "", Dwadziescia_Trzy),
                         Faktura("FV/3", "526-000-12-46", "2024-01-10", "", Dwadziescia_Trzy),
-                        Faktura("FV/4", "BRAK", "2024-01-10", "", Dwadziescia_Trzy),
-                        Faktura("FV/5", "", "2024-01-10", "", Dwadziescia_Trzy)))
+                        Faktura("FV/4", "", "2024-01-10", "", Dwadziescia_Trzy),
+                        Faktura("FV/5", "BRAK", "2024-01-10", "", Dwadziescia_Trzy),
+                        Faktura("FV/6", "7770001122", "2024-01-10", "", Dwadziescia_Trzy)))
         Dim Dok = Dokumenty()
         Assert.Equal({"ISTNIEJACY", "5260001246", "5260001246", "JEDNORAZOWY", "JEDNORAZOWY"},
                      {"FV/1", "FV/2", "FV/3", "FV/4", "FV/5"}.Select(Function(n) Dok(n)("Knt_Akronim")))
-        Assert.Equal(3, SQL("SELECT * FROM CDN.KntKarty").Rows.Count)
+        Assert.Equal(4, SQL("SELECT * FROM CDN.KntKarty").Rows.Count)
+        Assert.False(Dok.ContainsKey("FV/6"))
+        Assert.DoesNotContain("Dodano kontrahenta: [7770001122]", Log())
     End Sub
 
     <Fact>
@@ -65,8 +69,10 @@ Public Class ImportTesty
         Importuj(Tabela(Faktura("FV/1", "5260001246", "2024-01-10", "2024-02-15", Dwadziescia_Trzy, "50,00|4,00", "10|0,5"),
                         Faktura("FV/2", "5260001246", "2024-03-05", "", "200|46", "0|0"),
                         Faktura("FV/3", "BRAK", "2024-04-01", "2024-05-01", Dwadziescia_Trzy),
-                        Faktura("FV/4", "5260001246", "2024-03-06")))
+                        Faktura("FV/4", "5260001246", "2024-03-06"),
+                        Faktura("FV/5", "5260001246", "2024-03-07", "", Dwadziescia_Trzy, "1.234,56|284,00")))
         Dim Dok = Dokumenty()
+        Assert.False(Dok.ContainsKey("FV/5"))
         Assert.Equal(CLng(JK_CDNXL.JK_Data2XL(#2/15/2024#)), Dok("FV/1")("TrN_Data"))
         Assert.Equal({2L, 3L, 4L}, {"FV/1", "FV/2", "FV/3"}.Select(Function(n) Dok(n)("TrN_MiesiacVAT")))
         Assert.False(Dok.ContainsKey("FV/4"))
