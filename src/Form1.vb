@@ -264,11 +264,14 @@ Public Class Form1
                 mylocalReadCSVConnection.Open()
                 Dim mylocalReadCSVCommand As New OleDbCommand(sql_string, mylocalReadCSVConnection)
                 Dim mylocalDataAdapter As New OleDbDataAdapter(mylocalReadCSVCommand)
-                mylocalDataAdapter.Fill(JK_CDNXL._DataTable_FA)
-                mylocalDataAdapter.Dispose()
-                mylocalReadCSVCommand.Dispose()
-                mylocalReadCSVConnection.Close()
-                mylocalReadCSVConnection.Dispose()
+                Try
+                    mylocalDataAdapter.Fill(JK_CDNXL._DataTable_FA)
+                Finally
+                    mylocalDataAdapter.Dispose()
+                    mylocalReadCSVCommand.Dispose()
+                    mylocalReadCSVConnection.Close()
+                    mylocalReadCSVConnection.Dispose()
+                End Try
 
                 ' Import is enabled only after the fill succeeds. On an exception the button stays
                 ' disabled.
@@ -419,11 +422,14 @@ Public Class Form1
                 mylocalReadCSVConnection.Open()
                 Dim mylocalReadCSVCommand As New OleDbCommand(sql_string, mylocalReadCSVConnection)
                 Dim mylocalDataAdapter As New OleDbDataAdapter(mylocalReadCSVCommand)
-                mylocalDataAdapter.Fill(JK_CDNXL._DataTable_V7)
-                mylocalDataAdapter.Dispose()
-                mylocalReadCSVCommand.Dispose()
-                mylocalReadCSVConnection.Close()
-                mylocalReadCSVConnection.Dispose()
+                Try
+                    mylocalDataAdapter.Fill(JK_CDNXL._DataTable_V7)
+                Finally
+                    mylocalDataAdapter.Dispose()
+                    mylocalReadCSVCommand.Dispose()
+                    mylocalReadCSVConnection.Close()
+                    mylocalReadCSVConnection.Dispose()
+                End Try
 
                 Button_Zapisz.Enabled = True
 
