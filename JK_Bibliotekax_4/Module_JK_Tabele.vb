@@ -90,7 +90,7 @@ Public Module Module_JK_Tabele
     End Sub
 
     ''' <summary>Writes the server and database now in use to the status log.</summary>
-    Public Sub Tabeal_STAT()
+    Public Sub Tabela_STAT()
         Form_Status_Dodaj_Opis("Serwer: " & Connection_Baza.DataSource & ", baza: " & Connection_Baza.Database)
     End Sub
 End Module
