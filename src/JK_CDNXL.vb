@@ -528,17 +528,17 @@ Module JK_CDNXL
             Sesja_XL = 0
             Wynik_XL = 0
 
-            Dim LoginZnfo As New XLLoginInfo_20220
-            LoginZnfo.Wersja = Wersja_API_XL 'podaj wersję API dla której została napisana aplikacja
+            Dim LoginInfo As New XLLoginInfo_20220
+            LoginInfo.Wersja = Wersja_API_XL 'podaj wersję API dla której została napisana aplikacja
 
-            LoginZnfo.ProgramID = My.Application.Info.AssemblyName
-            LoginZnfo.Baza = myFirma
-            LoginZnfo.OpeIdent = CStr(Rejestr_Odczytaj("Operator"))
-            LoginZnfo.OpeHaslo = CStr(Rejestr_Odczytaj("Hasło"))
-            LoginZnfo.TrybWsadowy = 1
+            LoginInfo.ProgramID = My.Application.Info.AssemblyName
+            LoginInfo.Baza = myFirma
+            LoginInfo.OpeIdent = CStr(Rejestr_Odczytaj("Operator"))
+            LoginInfo.OpeHaslo = CStr(Rejestr_Odczytaj("Hasło"))
+            LoginInfo.TrybWsadowy = 1
 
 
-            Wynik_XL = cdn_api.cdn_api.XLLogin(LoginZnfo, Sesja_XL)
+            Wynik_XL = cdn_api.cdn_api.XLLogin(LoginInfo, Sesja_XL)
             If Wynik_XL <> 0 Then
                 Form_Status_Dodaj_Opis("#CBłąd logowania: " & Wynik_XL)
                 Return False
