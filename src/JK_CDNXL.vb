@@ -361,7 +361,7 @@ Module JK_CDNXL
     ''' </summary>
     Public Function JK_XLDodajPozycjeDokumentRejestruVAT(ByVal GIDNumer As Integer, ByVal _DataTable_FA_row As DataRow) As Boolean
         Dim Wynik_Pom As Boolean = True
-        Dim Wstawiono_23 As Boolean = False
+        Dim Wstawiono_VAT As Boolean = False
 
 
         '------------  5% --------------------------
@@ -402,7 +402,7 @@ Module JK_CDNXL
                     Form_Status_Dodaj_Opis("#C    Błąd: " & Wynik_XL)
                     Return False
                 Else
-                    Wstawiono_23 = True
+                    Wstawiono_VAT = True
                 End If
             End If
 
@@ -445,7 +445,7 @@ Module JK_CDNXL
                     Form_Status_Dodaj_Opis("#C    Błąd: " & Wynik_XL)
                     Return False
                 Else
-                    Wstawiono_23 = True
+                    Wstawiono_VAT = True
                 End If
 
             End If
@@ -487,7 +487,7 @@ Module JK_CDNXL
                     Form_Status_Dodaj_Opis("#C    Błąd: " & Wynik_XL)
                     Return False
                 Else
-                    Wstawiono_23 = True
+                    Wstawiono_VAT = True
                 End If
             End If
 
@@ -496,7 +496,7 @@ Module JK_CDNXL
             Return False
         End Try
 
-        If Wstawiono_23 = False Then
+        If Wstawiono_VAT = False Then
             Wynik_Pom = False ' nie dodaj dokumentu
         Else
             ' Dodawanie do dokumentu rejestru VAT powiodło się.
