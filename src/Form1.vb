@@ -159,7 +159,6 @@ Public Class Form1
 
     Private Sub ComboBox_Bazy_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox_Importuj_Do_Firmy.SelectedIndexChanged
         If JK_Bibliotekax_4.Module_JK_Licencja._Licencja_WersjaNr > 1 Then 'tylko dla wersji powyzej 1
-            Dim _Nazwa_Bazy As String
             Dim txtConn As String
             Dim tablica() As String = ComboBox_Importuj_Do_Firmy.Text.Split(New Char() {";"})
             ' Each item is "name;database", so tablica(1) is the catalog. An item without ";"
@@ -169,9 +168,7 @@ Public Class Form1
                       ";Initial Catalog=" & tablica(1) &
                       ";" & IIf(JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Integrated_Security, "Integrated Security=True",
                                 "user id=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_User &
-                                ";password=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Haslo).ToString
-
-            _Nazwa_Bazy = txtConn
+                                ";password=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Haslo)
 
             Try
                 ' Closing the previous connection may fail, e.g. when none exists yet. The empty
@@ -183,7 +180,7 @@ Public Class Form1
 
 
             End Try
-            JK_Bibliotekax_4.Module_JK_Tabele.Connection_Baza = New SqlClient.SqlConnection(_Nazwa_Bazy)
+            JK_Bibliotekax_4.Module_JK_Tabele.Connection_Baza = New SqlClient.SqlConnection(txtConn)
 
             JK_Bibliotekax_4.Module_JK_Tabele.Connection_Baza.Open()
 
