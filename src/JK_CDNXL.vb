@@ -74,7 +74,7 @@ Module JK_CDNXL
                                     ' 1. Odszukanie starych (programowych) pozycji VAT na fakturze.
                                     Dim BylyVat As Boolean = False
                                     For Each dr_VAT_7 In _DataTable_V7.Rows
-                                        If ((dr_VAT_7(10) & "").ToString.Trim = (dr_nag(8) & "").ToString.Trim) Then ' TrN_DokumentObcyNumer = NrFaktury
+                                        If ((dr_VAT_7(10) & "").Trim = (dr_nag(8) & "").Trim) Then ' TrN_DokumentObcyNumer = NrFaktury
                                             ' Odszukałem poprawny dokument
                                             BylyVat = True
                                             Exit For
@@ -86,7 +86,7 @@ Module JK_CDNXL
                                         Dim Licznik As Integer = 0
                                         ' Lecimy VATiki GTU z Saldo 7, ale puki nie ma:
                                         For licz_z_saldo_7 As Integer = 14 + IIf(POM_VAT_7 = True, 4, 0) To 40 + IIf(POM_VAT_7 = True, 4, 0)
-                                            If (dr_VAT_7(licz_z_saldo_7) & "").ToString <> "" Then
+                                            If (dr_VAT_7(licz_z_saldo_7) & "") <> "" Then
                                                 Licznik += 1
 
                                                 ' Odszukanie nazwy GTU
@@ -139,7 +139,7 @@ Module JK_CDNXL
                                     For Each dr_VAT_7_Spr As DataRow In _DataTable_V7.Rows
                                         ' This repeats the search above with the same condition,
                                         ' so bylVat always equals BylyVat.
-                                        If ((dr_VAT_7_Spr(10) & "").ToString.Trim = (dr_nag(8) & "").ToString.Trim) Then ' TrN_DokumentObcyNumer = NrFaktury
+                                        If ((dr_VAT_7_Spr(10) & "").Trim = (dr_nag(8) & "").Trim) Then ' TrN_DokumentObcyNumer = NrFaktury
                                             ' Odszukałem poprawny dokument
                                             bylVat = True
                                             Exit For
@@ -151,10 +151,9 @@ Module JK_CDNXL
                                         ' Column 13 (17 in the new format) holds the document type
                                         ' code. Single quotes are doubled before it goes into the
                                         ' SQL.
-                                        If (dr_VAT_7(13 + IIf(POM_VAT_7 = True, 4, 0)) & "").ToString <> "" Then
+                                        If (dr_VAT_7(13 + IIf(POM_VAT_7 = True, 4, 0)) & "") <> "" Then
                                             LicznikU += 1
-                                            Dim UdokTypJPK As String = ""
-                                            UdokTypJPK = (dr_VAT_7(13 + IIf(POM_VAT_7 = True, 4, 0)) & "").ToString
+                                            Dim UdokTypJPK As String = dr_VAT_7(13 + IIf(POM_VAT_7 = True, 4, 0)) & ""
 
                                             Dim SQL_Text As String = "update CDN.TraNag set TrN_DokTypJPK = '" & UdokTypJPK.Replace("'", "''") & "' where TrN_GIDNumer = " & Dokumet_GIDNumer
                                             Tabela_WykonajPolecenie(SQL_Text)
@@ -235,7 +234,7 @@ Module JK_CDNXL
                 .ZwrTyp = IIf(POM_isKorekta = True, IIf(_is_Sprzedaz = True, 2041, 1529), 0)
                 .Korekta = IIf(POM_isKorekta = True, 1, 0)
                 If POM_isKorekta = True Then
-                    .Docelowy = CStr(pom_tab_TraNag_row("KorektaDo") & "")
+                    .Docelowy = pom_tab_TraNag_row("KorektaDo") & ""
                 End If
                 .Forma = 10
                 .Opis = "Dokument pochodzący z pliku: " & FileName1
@@ -626,11 +625,11 @@ Module JK_CDNXL
             ZwrInfo.MaxDniPoTerminie = 999
             ' The name is split into three 50-character parts; anything past 150 characters is
             ' dropped.
-            ZwrInfo.Nazwa1 = Mid((pom_tab_TraNag_row(9) & "").ToString, 1, 50)
+            ZwrInfo.Nazwa1 = Mid(pom_tab_TraNag_row(9) & "", 1, 50)
             Kontrahent_Nazwa1 = ZwrInfo.Nazwa1
-            ZwrInfo.Nazwa2 = Mid((pom_tab_TraNag_row(9) & "").ToString, 51, 50)
+            ZwrInfo.Nazwa2 = Mid(pom_tab_TraNag_row(9) & "", 51, 50)
 
-            ZwrInfo.Nazwa3 = Mid((pom_tab_TraNag_row(9) & "").ToString, 101, 50)
+            ZwrInfo.Nazwa3 = Mid(pom_tab_TraNag_row(9) & "", 101, 50)
 
             ' Adres w formacie: ulica, miasto, kod pocztowy
 
