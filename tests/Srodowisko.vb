@@ -15,6 +15,8 @@ Public Module Srodowisko
 
     Public Sub Przygotuj()
         If Serwer IsNot Nothing Then Return
+        ' Mono's file dialog falls back to the Desktop folder when its last folder is gone, and asks about it if missing.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Folder = IO.Path.Combine(IO.Path.GetTempPath(), "jk_testy_" & Guid.NewGuid().ToString("N"))
         Serwer = New SqlServer.Serwer_TDS(Folder, 0)
         Rejestr_Zapisz("Serwer", "127.0.0.1," & Serwer.Port)
